@@ -22,13 +22,11 @@ Public Class MainWindow
             Call clsCategories.Initialize()
             Call Categories.LoadCategories()
             Dim stats = New ucStatistics()
-            AddHandler stats.Loaded, Sub()
-                                         ' ContextIdle defers enabling the tab until queued layout
-                                         ' and render work after Loaded has run.
-                                         Me.Dispatcher.BeginInvoke(New Action(Sub()
-                                                                                  tabStatistics.IsEnabled = True
-                                                                              End Sub), System.Windows.Threading.DispatcherPriority.ContextIdle)
-                                     End Sub
+            ' ContextIdle defers enabling the tab until queued layout
+            ' and render work after Loaded has run.
+            Me.Dispatcher.BeginInvoke(New Action(Sub()
+                                                     tabStatistics.IsEnabled = True
+                                                 End Sub), System.Windows.Threading.DispatcherPriority.ContextIdle)
             tabStatistics.Content = stats
         Catch ex As Exception
             Call clsError.ShowError(ex)

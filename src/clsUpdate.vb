@@ -89,6 +89,8 @@ Public Class clsUpdate
                     streamOK = True
                 End If
             End While
+            ' Closing the response frees its connection for the next check.
+            tstream.Close()
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try
