@@ -6,11 +6,14 @@ Public Class clsError
 #Region "Methods"
 
     ''' <summary>
-    ''' Shows the error dialog for ex and waits until the user closes it.
+    ''' Shows the error dialog for ex on the UI thread, from any thread, and waits until the user
+    ''' closes it.
     ''' </summary>
     Public Shared Sub ShowError(ex As Exception)
-        Dim dlg As New winError(ex)
-        dlg.ShowDialog()
+        System.Windows.Application.Current.Dispatcher.Invoke(Sub()
+                                                                 Dim dlg As New winError(ex)
+                                                                 dlg.ShowDialog()
+                                                             End Sub)
     End Sub
 
 #End Region
