@@ -51,6 +51,7 @@ Class ucCollection
 
     Sub LoadCategories()
         Try
+            cboCategories.Items.Clear()
             ' Deal with the "Any" category by hand. Its code is 0.
             Dim xx As New ComboBoxItem
             xx.Content = "Any category"
