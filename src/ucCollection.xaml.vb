@@ -332,12 +332,13 @@ Class ucCollection
             Dim awds As String() = clsCategories.GetExpandedCategoryNames(m_SelectedCategoryID)
             If tvMovies IsNot Nothing Then
                 Dim root As TreeViewItem = tvMovies.Items(0)
-                ' A title is shown when at least one of its awards falls in the selected category.
-                ' An empty m_SelectedCategory means any category.
+                ' A title is shown when at least one of its awards falls in the selected category,
+                ' and only those awards are shown. An empty m_SelectedCategory means any category.
                 For i As Integer = 0 To root.Items.Count - 1
                     Dim node As TreeViewItem = root.Items(i)
                     node.Visibility = Visibility.Collapsed
                     For Each child As TreeViewItem In node.Items
+                        child.Visibility = Visibility.Collapsed
                         Dim cat As String = ExtractCategory(CType(child.Header, TextBlock).Text)
                         If m_SelectedCategory = String.Empty OrElse awds.Contains(cat) Then
                             node.Visibility = Visibility.Visible
