@@ -22,6 +22,10 @@ Public Class ucStatistics
     Private WithEvents m_DispTimer As New DispatcherTimer
     Private m_PersonRoot As New TreeViewItem
     Private m_WinnersOnly As Boolean = False
+    ''' <summary>
+    ''' The list of the latest load; a build for any other list is dropped.
+    ''' </summary>
+    Private m_LatestAwards As SortedList(Of String, List(Of StructPerson))
     Public Event StatisticsDone()
 
     ''' <summary>
@@ -151,6 +155,8 @@ Public Class ucStatistics
                         End If
                     Next
                 End Sub)
+            ' A newer load has cleared the root since this one started, so its groups are not added.
+            If listAwards IsNot Me.m_LatestAwards Then Return
 
             ' Add to tree view
             For i As Integer = slDuplicates.Count - 1 To 0 Step -1
@@ -209,6 +215,7 @@ Public Class ucStatistics
     Private Async Sub GetPersonStats()
         Try
             Dim listAwards = New SortedList(Of String, List(Of StructPerson))
+            Me.m_LatestAwards = listAwards
             Await Task.Run(
                 Sub()
                     ' The database is read on a worker thread; the tree is built later, in
@@ -268,7 +275,8 @@ Public Class ucStatistics
     Private Sub rbAll_Click(sender As Object, e As RoutedEventArgs) Handles rbAll.Click
         Try
             Me.m_WinnersOnly = False
-            ' Old groups are removed before the refill so results of the two filters never mix.
+            ' Old groups are removed before the refill, and a load still running is dropped, so
+            ' results of the two filters never mix.
             Me.m_PersonRoot.Items.Clear()
             Me.m_PersonRoot.Header = "Working ..."
             Me.GetPersonStats()
