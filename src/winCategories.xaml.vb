@@ -38,9 +38,9 @@ Class winCategories
                 txt.Width = cWidth
                 txt.Text = m_cats.Values.Item(I)
                 txt.TextWrapping = TextWrapping.Wrap
-                ' Tag holds the position in m_cats, not its key. Position 0 is skipped, so combo
-                ' item k has Tag k+1.
-                txt.Tag = I
+                ' Tag holds the key in m_cats. Position 0 is skipped, so combo item k has the key
+                ' at position k+1.
+                txt.Tag = m_cats.Keys.Item(I)
                 cb.Items.Add(txt)
             Next
         Catch ex As Exception
@@ -105,10 +105,10 @@ Class winCategories
                 cb = New ComboBox
                 fillcombo(cb)
                 ' The row's key looks up the stored value, which is then matched against the combo
-                ' Tags, which are m_cats positions.
+                ' Tags, which are m_cats keys. The row's key is saved back in UpdateIndex.
                 Dim idx As Integer = m_cats.Keys.Item(I)
                 cb.SelectedIndex = GetIndex(cb, m_Index.Item(idx))
-                cb.Tag = I
+                cb.Tag = idx
 
                 'Add the controls to the group
                 spl.Children.Add(txt)
@@ -159,9 +159,9 @@ Class winCategories
             For I As Integer = 0 To lstCategories.Items.Count - 1
                 cb = CType(CType(lstCategories.Items(I), StackPanel).Children.Item(1), ComboBox)
                 ' Suggested values are 1-based positions, applied to rows in key order. A value of
-                ' 3 selects combo item 2, whose Tag is 3. If the file has fewer entries than there
-                ' are rows, this stops at the first missing row, and the earlier rows keep their
-                ' new selections.
+                ' 3 selects combo item 2, whose Tag is the key at position 3. If the file has fewer
+                ' entries than there are rows, this stops at the first missing row, and the earlier
+                ' rows keep their new selections.
                 cb.SelectedIndex = sug.Values(I) - 1
             Next
         Catch ex As Exception
