@@ -38,15 +38,15 @@ Public Class winError
         Dim lines() As String
         Dim Result As Text.StringBuilder
 
-        ' Splitting on vbCr leaves each later piece starting with vbLf, so appended lines keep
-        ' their breaks.
+        ' Splitting on vbCr leaves each later piece starting with vbLf, so a vbCr put back in
+        ' front keeps each break a vbCrLf, which the mail body sends as %0D%0A.
         lines = ErrorText.Split(vbCr)
 
         Result = New Text.StringBuilder
         Result.Append(lines(0))
 
         For Each line In lines
-            If line.Contains(".vb:") Then Result.Append(line)
+            If line.Contains(".vb:") Then Result.Append(vbCr & line)
         Next
 
 
