@@ -67,30 +67,31 @@ Public Class clsUpdate
         Try
             ' The list is rebuilt on every check and kept in shared state for NewExists.
             dict = New Dictionary(Of String, String)
-            Dim wClient As New WebClient()
-            Dim stream As Stream
-            Dim tstream As StreamReader
-            Dim lines As String()
-            Try
-                wClient.Headers.Add("User-Agent: Other")
-                stream = wClient.OpenRead(VersionFile)
-            Catch ex As Exception
-                Return False
-            End Try
-            tstream = New StreamReader(stream)
-            While tstream.Peek() >= 0
-                ' An empty separator array splits on whitespace, so each usable line is "Name
-                ' Version". Lines with any other number of fields are skipped.
-                lines = tstream.ReadLine().Split(New [Char]() {})
-                If lines.Count = 2 Then
-                    ' A repeated name makes Add throw. The error is shown and reading stops, with
-                    ' earlier lines kept.
-                    dict.Add(lines(0), lines(1))
-                    streamOK = True
-                End If
-            End While
-            ' Closing the response frees its connection for the next check.
-            tstream.Close()
+            Using wClient As New WebClient()
+                Dim stream As Stream
+                Dim lines As String()
+                Try
+                    wClient.Headers.Add("User-Agent: Other")
+                    stream = wClient.OpenRead(VersionFile)
+                Catch ex As Exception
+                    Return False
+                End Try
+                ' Closing the response, also when reading fails, frees its connection for the next
+                ' check.
+                Using tstream As New StreamReader(stream)
+                    While tstream.Peek() >= 0
+                        ' An empty separator array splits on whitespace, so each usable line is
+                        ' "Name Version". Lines with any other number of fields are skipped.
+                        lines = tstream.ReadLine().Split(New [Char]() {})
+                        If lines.Count = 2 Then
+                            ' A repeated name makes Add throw. The error is shown and reading
+                            ' stops, with earlier lines kept.
+                            dict.Add(lines(0), lines(1))
+                            streamOK = True
+                        End If
+                    End While
+                End Using
+            End Using
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try
