@@ -12,7 +12,7 @@ Class ucCollection
     End Structure
     Private m_Dict As Dictionary(Of String, ProfilerData.clsProfile)
     Private m_List() As ProfilerData.ProData.TitleID
-    Private m_MoveList As SortedList(Of String, Dictionary(Of String, List(Of String)))
+    Private m_MovieList As SortedList(Of String, Dictionary(Of String, List(Of String)))
     Private m_objData As ProfilerData.ProData
     Private m_Root As TreeViewItem
     Public Sub Load(Filename As String)
@@ -21,7 +21,7 @@ Class ucCollection
             dpOptions.IsEnabled = False
             m_objData = New ProfilerData.ProData
             AddHandler m_objData.ProgressChanged, AddressOf objData_ProgressChanged
-            AddHandler m_objData.RunWorkerCompleted, AddressOf objData_RunWorkedCompleted
+            AddHandler m_objData.RunWorkerCompleted, AddressOf objData_RunWorkerCompleted
             AddHandler cboCategories.SelectionChanged, AddressOf cboCategories_SelectionChanged
             AddHandler rbAll.Checked, AddressOf rbAll_Checked
 
@@ -35,11 +35,11 @@ Class ucCollection
     Private Sub objData_ProgressChanged(sender As Object, e As System.ComponentModel.ProgressChangedEventArgs)
         pbarLoad.Value = e.ProgressPercentage
     End Sub
-    Private Sub objData_RunWorkedCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub objData_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
         Try
             ' Each completed load starts with empty lookups, so titles from an earlier load do not
             ' remain.
-            m_MoveList = New SortedList(Of String, Dictionary(Of String, List(Of String)))
+            m_MovieList = New SortedList(Of String, Dictionary(Of String, List(Of String)))
             m_Dict = m_objData.ProfilerDictionary
             m_InfoDict = New Dictionary(Of String, InfoStruct)
             m_List = m_objData.TitleList
@@ -53,10 +53,10 @@ Class ucCollection
         Try
             cboCategories.Items.Clear()
             ' Deal with the "Any" category by hand. Its code is 0.
-            Dim xx As New ComboBoxItem
-            xx.Content = "Any category"
-            xx.Tag = "0"
-            cboCategories.Items.Add(xx)
+            Dim anyItem As New ComboBoxItem
+            anyItem.Content = "Any category"
+            anyItem.Tag = "0"
+            cboCategories.Items.Add(anyItem)
 
             ' Only categories returned by GetConflatedCategories are offered.
             Dim arr() As Integer = clsCategories.GetConflatedCategories()
@@ -152,8 +152,7 @@ Class ucCollection
                 m_SelectedCategory = String.Empty
                 m_SelectedCategoryID = 0
             End If
-            Dim winner As Boolean = rbWinner.IsChecked.Value
-            ShowNodes(winner)
+            ShowNodes(rbWinner.IsChecked.Value)
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try
@@ -162,8 +161,8 @@ Class ucCollection
         Try
             ' This runs on a worker thread through Task.Run, so it must not touch controls
             ' directly. SetBar marshals the progress updates.
-            Using connToo As SQLite.SQLiteConnection = New SQLite.SQLiteConnection(modCommon.g_connectionstring)
-                connToo.Open()
+            Using conn As SQLite.SQLiteConnection = New SQLite.SQLiteConnection(modCommon.g_connectionstring)
+                conn.Open()
                 ' Reports progress about every 1% of profiles, but never more often than every 5.
                 ' For example, 2000 profiles give steps 20, and 300 give 5.
                 Dim steps As Integer = m_Dict.Count \ 100
@@ -176,10 +175,9 @@ Class ucCollection
                     Dim stitle As String = profile.Title
                     Dim soriginal As String = profile.OriginalTitle
                     Dim syear As String = profile.ProductionYear
-                    Dim Review As Double = profile.ReviewMovie
 
                     Dim info As New InfoStruct
-                    info.Review = Review
+                    info.Review = profile.ReviewMovie
                     info.ID = profile.ID
                     ' This key must match the one AddMovie rebuilds from the tree label, or the
                     ' title gets rating 0 and an empty profile ID. The first profile with a given
@@ -199,11 +197,11 @@ Class ucCollection
                     Else
                         sql = "SELECT MovieID from Movies WHERE Title LIKE @title AND Year LIKE @year"
                     End If
-                    Using commToo As New SQLite.SQLiteCommand(sql, connToo)
-                        commToo.Parameters.AddWithValue("@title", stitle)
-                        commToo.Parameters.AddWithValue("@year", syear)
-                        commToo.Parameters.AddWithValue("@original", soriginal)
-                        Using reader As SQLite.SQLiteDataReader = commToo.ExecuteReader()
+                    Using cmd As New SQLite.SQLiteCommand(sql, conn)
+                        cmd.Parameters.AddWithValue("@title", stitle)
+                        cmd.Parameters.AddWithValue("@year", syear)
+                        cmd.Parameters.AddWithValue("@original", soriginal)
+                        Using reader As SQLite.SQLiteDataReader = cmd.ExecuteReader()
                             Do While reader.Read()
                                 ' Every matching MovieID is looked up, but only the first row's
                                 ' awards are stored for a given key, because ContainsKey skips
@@ -215,8 +213,8 @@ Class ucCollection
                                 If soriginal <> String.Empty Then
                                     skey = String.Format("{0} ({1}) ({2})", stitle, soriginal, syear)
                                 End If
-                                If m_MoveList.ContainsKey(skey) = False Then
-                                    m_MoveList.Add(String.Format("{0}", skey), dict)
+                                If m_MovieList.ContainsKey(skey) = False Then
+                                    m_MovieList.Add(skey, dict)
                                 End If
 
                             Loop
@@ -409,10 +407,10 @@ Class ucCollection
             m_Root.IsExpanded = True
             ' The code after Await runs on the UI thread again, so nodes can be built here.
             ' SortedList keeps titles in key order.
-            For i As Integer = 0 To m_MoveList.Count - 1
-                AddMovie(m_MoveList.Keys(i), m_MoveList.Values(i))
+            For i As Integer = 0 To m_MovieList.Count - 1
+                AddMovie(m_MovieList.Keys(i), m_MovieList.Values(i))
             Next
-            ShowNumHits(m_MoveList.Count)
+            ShowNumHits(m_MovieList.Count)
             ' Options stay disabled until the whole tree exists, so filtering never walks a partly
             ' built tree.
             dpOptions.IsEnabled = True
