@@ -116,11 +116,11 @@ Class ucCollection
             m_Root.Items.Add(node)
 
             ' Collect its awards
-            For Each strCategory As String In dictAwards.Keys ' strCategory = "Best Actress in a supporting role (Nominee)"
+            For Each strCategory As String In dictAwards.Keys ' strCategory = "Best Actress in a supporting role (Nominated)"
                 Dim subNode As New TreeViewItem
                 Dim tblock As New TextBlock
                 tblock.Text = strCategory
-                If strCategory.EndsWith("(Winner)") Then
+                If strCategory.EndsWith(winTag) Then
                     tblock.FontStyle = FontStyles.Italic
                     tblock.FontWeight = FontWeights.Bold
                 End If
@@ -236,7 +236,7 @@ Class ucCollection
         End Try
     End Sub
     ''' <summary>
-    ''' This strips the trailing "(Winner)" or "(Nominee)". For example, "Best Director (Winner)"
+    ''' This strips the trailing "(Winner)" or "(Nominated)". For example, "Best Director (Winner)"
     ''' gives "Best Director". Text without "(" reports an error and returns an empty string.
     ''' </summary>
     Private Function ExtractCategory(Data As String) As String
@@ -355,7 +355,7 @@ Class ucCollection
                                 child.Visibility = Visibility.Collapsed
                                 Dim sstring As String = CType(child.Header, TextBlock).Text.Trim
                                 Dim cat As String = ExtractCategory(sstring)
-                                Dim bWinner As Boolean = sstring.EndsWith("(Winner)")
+                                Dim bWinner As Boolean = sstring.EndsWith(winTag)
                                 If m_SelectedCategory = String.Empty OrElse awds.Contains(cat) Then
                                     If bWinner Then
                                         node.Visibility = Visibility.Visible

@@ -34,7 +34,7 @@ Public Class ucMovies
                     For Each categoryName As String In movieAwards.Keys
                         Dim awardText As New TextBlock With {.Text = categoryName}
                         ' Keys ending in "(Winner)" are shown bold italic.
-                        If categoryName.EndsWith("(Winner)") Then
+                        If categoryName.EndsWith(winTag) Then
                             awardText.FontStyle = FontStyles.Italic
                             awardText.FontWeight = FontWeights.Bold
                         End If

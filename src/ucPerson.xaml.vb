@@ -19,7 +19,7 @@ Public Class ucPerson
         Try
             Dim category As String
             Dim movie As String
-            Dim nominee As String
+            Dim awardTag As String
 
             ' Get the year's category winner.
             Using cn As New SQLiteConnection(modCommon.g_connectionstring)
@@ -44,9 +44,9 @@ Public Class ucPerson
                     movie = clsTitleCase.ToTitleCase(CStr(cmd2.ExecuteScalar()))
                 End Using
 
-                nominee = "(Nominated)"
+                awardTag = nominatedTag
                 If won Then
-                    nominee = "(Winner)"
+                    awardTag = winTag
                 End If
 
                 Dim forMovie As String = String.Empty
@@ -57,10 +57,9 @@ Public Class ucPerson
                 End If
 
                 Dim strAward As String = String.Format("{0} {1} {2} {3}",
-                                                       year, category, forMovie, nominee)
+                                                       year, category, forMovie, awardTag)
                 Dim tbAward = New TextBlock With {.Text = strAward}
-                ' This must match the "(Winner)" literal set above, or wins lose their styling.
-                If nominee = "(Winner)" Then
+                If won Then
                     tbAward.FontWeight = FontWeights.Bold
                     tbAward.FontStyle = FontStyles.Italic
                 End If
