@@ -28,7 +28,7 @@ Public Class ucMovies
                     lstMovies.Items.Clear()
                     lstMovies.Items.Add(movieBox)
 
-                    Dim movieAwards As Dictionary(Of String, List(Of String)) = clsMovieAwards.GetMovieAwards(CStr(movieid), movieName)
+                    Dim movieAwards As Dictionary(Of String, List(Of String)) = clsMovieAwards.GetMovieAwards(movieid, movieName)
 
                     ' Loop through the movies awards
                     For Each categoryName As String In movieAwards.Keys
@@ -77,13 +77,13 @@ Public Class ucMovies
 
                     Using reader As SQLiteDataReader = dbcmd.ExecuteReader()
                         While reader.Read()
-                            Dim m_Movie As String = clsTitleCase.ToTitleCase(reader.GetString(0))
-                            Dim m_Id As Integer = reader.GetInt32(1)
-                            Dim m_year As String = reader.GetString(2)
+                            Dim title As String = clsTitleCase.ToTitleCase(reader.GetString(0))
+                            Dim id As Integer = reader.GetInt32(1)
+                            Dim year As String = reader.GetString(2)
 
                             Dim lstItem As New ListBoxItem()
-                            lstItem.Content = String.Format("{0} ({1})", m_Movie, m_year)
-                            lstItem.Tag = m_Id
+                            lstItem.Content = String.Format("{0} ({1})", title, year)
+                            lstItem.Tag = id
                             lstMovies.Items.Add(lstItem)
                         End While
                     End Using

@@ -82,10 +82,9 @@ Public Class ucPerson
             If lstPersons.SelectedIndex >= 0 Then
                 If TypeOf lstPersons.SelectedItem Is ListBoxItem Then
                     Dim li As ListBoxItem = CType(lstPersons.SelectedItem, ListBoxItem)
-                    Dim Nominee As String = CStr(li.Content)
+                    m_Nominee = CStr(li.Content)
                     ' Tag holds the PersonID stored by SearchPerson.
                     Dim NomineeID As Integer = CInt(li.Tag)
-                    m_Nominee = Nominee
 
                     lstPersons.Items.Clear()
 
@@ -214,7 +213,7 @@ Public Class ucPerson
     ''' Backspace in the list reruns the search and returns from the award view; blank text in
     ''' Contains mode becomes "%%", which matches every name.
     ''' </summary>
-    Private Sub lstPersons_KeyUp(ByVal sender As System.Object, ByVal e As System.Windows.Input.KeyEventArgs) _
+    Private Sub lstPersons_PreviewKeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.KeyEventArgs) _
                 Handles lstPersons.PreviewKeyDown
         Try
             If e.Key = Key.Back Then
