@@ -129,7 +129,7 @@ Public Class ucStatistics
 
     Private Async Sub BuildPersonTree(listAwards As SortedList(Of String, List(Of StructPerson)))
         Try
-            ' How many times was a personn nominated ?
+            ' How many times was a person nominated ?
             Dim slDuplicates As New SortedList(Of Integer, List(Of String))
 
             ' Counting runs off the UI thread, and the TreeViewItems below are created after the
@@ -138,19 +138,17 @@ Public Class ucStatistics
                 Sub()
                     For i As Integer = 0 To listAwards.Count - 1
                         Dim personName As String = listAwards.Keys(i)
-                        ' The count is held as a String and converted back to Integer for the
-                        ' comparison and the key, so groups sort numerically, e.g. 10 after 9, not
-                        ' between 1 and 2.
-                        Dim sIntStr As String = listAwards.Values(i).Count
+                        ' The count is the key, so groups sort numerically, e.g. 10 after 9.
+                        Dim count As Integer = listAwards.Values(i).Count
                         ' Names with a single entry are dropped here, so an empty source or all
                         ' single entries leaves only the root.
-                        If sIntStr > 1 Then
-                            If slDuplicates.ContainsKey(sIntStr) Then
-                                slDuplicates.Item(sIntStr).Add(personName)
+                        If count > 1 Then
+                            If slDuplicates.ContainsKey(count) Then
+                                slDuplicates.Item(count).Add(personName)
                             Else
                                 Dim l As New List(Of String)
                                 l.Add(personName)
-                                slDuplicates.Add(sIntStr, l)
+                                slDuplicates.Add(count, l)
                             End If
                         End If
                     Next
