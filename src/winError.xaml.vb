@@ -24,7 +24,7 @@ Public Class winError
         txtProgram.Text = App.ProductName
         txtVersion.Text = String.Format("{0}.{1}.{2}", App.Version.Major, App.Version.Minor, App.Version.Build)
         App = Nothing
-        txtTime.Text = Now.ToShortDateString & " " & Now.ToLongTimeString & ""
+        txtTime.Text = Now.ToShortDateString & " " & Now.ToLongTimeString
         txtOS.Text = My.Computer.Info.OSFullName
         txtError.Text = FilterErrorText(m_Ex.ToString)
 
@@ -58,15 +58,15 @@ Public Class winError
         Dim EmailTo As String
         Dim Subject As String
         Dim Body As String
-        Dim Commad As String
+        Dim Command As String
 
         Try
             EmailTo = "bugreport@mail.example"
             Subject = String.Format("Error in {0}", txtProgram.Text)
             ' A mailto body is part of a URL, so line breaks are sent as percent-encoded %0D%0A.
             Body = String.Format("{0} ver. {1}%0D%0ATime: {2}%0D%0AOS: {3}%0D%0A%0D%0A{4}", txtProgram.Text, txtVersion.Text, txtTime.Text, txtOS.Text, txtError.Text.Replace(vbCrLf, "%0D%0A"))
-            Commad = String.Format("mailto:{0}?subject={1}&body={2}", EmailTo, Subject, Body)
-            Process.Start(Commad)
+            Command = String.Format("mailto:{0}?subject={1}&body={2}", EmailTo, Subject, Body)
+            Process.Start(Command)
 
         Catch ex As Exception
             MessageBox.Show("Unable to create email")
