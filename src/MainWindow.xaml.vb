@@ -42,8 +42,7 @@ Public Class MainWindow
 
     Private Sub mnuEditCategories_Click(sender As System.Object, e As RoutedEventArgs) Handles mnuEditCategories.Click
         Try
-            Dim dlg As winCategories = Nothing
-            dlg = New winCategories()
+            Dim dlg As New winCategories()
             ' ShowDialog returns a nullable Boolean, so Nothing or False both skip the reload.
             If (dlg.ShowDialog()) Then
                 ' Refresh the data before rebuilding the tab that displays it.

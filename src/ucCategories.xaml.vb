@@ -120,7 +120,6 @@ Public Class ucCategories
             ' Only select winners here
             If cboCategories.SelectedIndex >= 0 Then
                 Dim cbi As ComboBoxItem = DirectCast(cboCategories.SelectedItem, ComboBoxItem)
-                Dim CategoryName As String = CStr(cbi.Content)
                 Dim CategoryId As Integer = CInt(cbi.Tag)
                 Dim expCatList = clsCategories.GetExpandedCategoryIDs(CategoryId)
                 ' The IDs are Integers, so only digits and commas go into the IN list, e.g. {3,17}
