@@ -56,9 +56,9 @@ Public Class clsUpdate
     End Function
 
     Public Shared Function CheckUpdate() As String
-        Dim versionElements As Version = My.Application.Info.Version
+        Dim ver As Version = My.Application.Info.Version
         ' Only major.minor.build are used, to match the three-part form compared in NewExists.
-        Dim vers As String = $"{versionElements.Major}.{versionElements.Minor}.{versionElements.Build}"
+        Dim vers As String = $"{ver.Major}.{ver.Minor}.{ver.Build}"
         Return CheckUpdate(My.Application.Info.ProductName, vers)
     End Function
 

@@ -49,15 +49,15 @@ Public Class ucOverview
             ' Clearing prevents duplicate nodes if the tree is built again.
             tvOverview.Items.Clear()
 
-            Dim categoryKey As String
+            Dim parentName As String
             Dim categories As List(Of String)
 
             For i As Integer = 0 To (m_overviewList.Count - 1)
-                categoryKey = m_overviewList.Keys(i)
+                parentName = m_overviewList.Keys(i)
                 categories = m_overviewList.Values(i)
 
                 Dim parentnode As New TreeViewItem()
-                parentnode.Header = categoryKey
+                parentnode.Header = parentName
 
                 For Each category As String In categories
                     Dim childnode As New TreeViewItem()

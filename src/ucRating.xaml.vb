@@ -32,12 +32,12 @@ Public Class ucRating
             Dim img = New Image()
             img.Height = 15
 
-            Dim img2 = New BitmapImage()
-            img2.BeginInit()
+            Dim bitmap = New BitmapImage()
+            bitmap.BeginInit()
             ' Name must match a PNG under Resources in the application assembly.
-            img2.UriSource = New Uri($"pack://application:,,,/Resources/{Name}.png", UriKind.Absolute)
-            img2.EndInit()
-            img.Source = img2
+            bitmap.UriSource = New Uri($"pack://application:,,,/Resources/{Name}.png", UriKind.Absolute)
+            bitmap.EndInit()
+            img.Source = bitmap
             spStars.Children.Add(img)
         Catch ex As Exception
             clsError.ShowError(ex)
